@@ -142,7 +142,8 @@ Public Class Calculo
                 CT2 = Formulas.CT(CI2, CJ2)
                 CT3 = Formulas.CT(CI3, CJ3)
 
-                ' A candidate is chosen only when it is strictly cheaper than both of the others.
+                ' A catalogue section is chosen only when it is strictly cheaper than both of the
+                ' others. Otherwise the technical section is kept.
                 If CT1 < CT2 And CT1 < CT3 Then
 
                     seccElegida = seccNominal1
@@ -161,7 +162,7 @@ Public Class Calculo
                     CTElegido = CT2
                     TCF = R2
 
-                ElseIf CT3 < CT1 And CT3 < CT2 Then
+                Else
 
                     seccElegida = seccNominal
                     pesoElegido = pesoCable
