@@ -82,7 +82,7 @@ Namespace Global.System.Data.OleDb
 
             Dim comando As SqliteCommand = conexion.Conexion.CreateCommand()
             comando.CommandText = traducido.ToString()
-            For i As Integer = 0 To Math.Min(marcas, Parameters.Valores.Count) - 1
+            For i As Integer = 0 To Parameters.Valores.Count - 1
                 comando.Parameters.AddWithValue("@p" & (i + 1), Parameters.Valores(i))
             Next
             Return comando
