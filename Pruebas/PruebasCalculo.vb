@@ -33,7 +33,7 @@ Public Class PruebasCalculo
     ' With a tripolar cable, a circuit with neutral has no cable count, and 1000 A on a
     ' three-phase circuit gives an economic section above 400 mm².
     <Theory>
-    <InlineData("4", 150)>
+    <InlineData("4", 100)>
     <InlineData("3", 1000)>
     Public Sub realizaCalculoSeDetieneSinGuardarElCircuito(ByVal idTipoCircuito As String, ByVal corrienteMaxima As Double)
         ejecuta(proyecto, "UPDATE DatosGenerales SET idTipoCable=3")
