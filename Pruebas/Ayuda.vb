@@ -14,20 +14,11 @@ Friend Module Ayuda
 
     Public Function creaArchivo(ByVal script As String) As String
         Dim ruta As String = Path.GetTempFileName()
-        ejecuta(ruta, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "datos", script)))
+        consulta(ruta, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "datos", script)))
         Return ruta
     End Function
 
-    Public Sub ejecuta(ByVal ruta As String, ByVal sql As String)
-        Using conexion As New SqliteConnection("Data Source=" & ruta & ";Pooling=False")
-            conexion.Open()
-            Using comando As SqliteCommand = conexion.CreateCommand()
-                comando.CommandText = sql
-                comando.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
+    ' Runs the SQL, a whole script too, and returns the first value it reads.
     Public Function consulta(ByVal ruta As String, ByVal sql As String) As Object
         Using conexion As New SqliteConnection("Data Source=" & ruta & ";Pooling=False")
             conexion.Open()

@@ -36,7 +36,7 @@ Public Class PruebasCalculo
     <InlineData("4", 100)>
     <InlineData("3", 1000)>
     Public Sub realizaCalculoSeDetieneSinGuardarElCircuito(ByVal idTipoCircuito As String, ByVal corrienteMaxima As Double)
-        ejecuta(proyecto, "UPDATE DatosGenerales SET idTipoCable=3")
+        consulta(proyecto, "UPDATE DatosGenerales SET idTipoCable=3")
         agregaCircuito(idTipoCircuito, "Alimentador", corrienteMaxima)
         Using reloj = cierraMensajes()
             Assert.False(Calculo.realizaCalculo(proyecto))

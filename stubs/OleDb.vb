@@ -42,7 +42,7 @@ Namespace Global.System.Data.OleDb
     Friend Class OleDbCommand
         Public ReadOnly Parameters As New OleDbParameterCollection
         Private ReadOnly sql As String
-        Private ReadOnly conexion As OleDbConnection
+        Friend ReadOnly conexion As OleDbConnection
 
         Public Sub New(ByVal sql As String, ByVal conexion As OleDbConnection)
             Me.sql = sql
@@ -91,28 +91,24 @@ Namespace Global.System.Data.OleDb
 
     Friend Class OleDbDataAdapter
         Public ReadOnly SelectCommand As OleDbCommand
-        Private ReadOnly conexion As OleDbConnection
 
         Public Sub New(ByVal sql As String, ByVal conexion As OleDbConnection)
             SelectCommand = New OleDbCommand(sql, conexion)
-            Me.conexion = conexion
         End Sub
 
         ' Opens and closes the connection itself when it is closed.
-        Public Function Fill(ByVal datos As DataSet, ByVal tabla As String) As Integer
+        Public Sub Fill(ByVal datos As DataSet, ByVal tabla As String)
+            Dim conexion As OleDbConnection = SelectCommand.conexion
             Dim abierta As Boolean = conexion.Conexion.State = ConnectionState.Open
             If Not abierta Then conexion.Open()
             Try
-                If Not datos.Tables.Contains(tabla) Then datos.Tables.Add(tabla)
-                Dim antes As Integer = datos.Tables(tabla).Rows.Count
                 Using lector As SqliteDataReader = SelectCommand.ejecutaLectura()
-                    datos.Tables(tabla).Load(lector)
+                    datos.Tables.Add(tabla).Load(lector)
                 End Using
-                Return datos.Tables(tabla).Rows.Count - antes
             Finally
                 If Not abierta Then conexion.Close()
             End Try
-        End Function
+        End Sub
     End Class
 
 End Namespace
