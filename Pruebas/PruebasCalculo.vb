@@ -30,18 +30,22 @@ Public Class PruebasCalculo
         Assert.Equal("Iluminação", tabla.Rows(1)("descripcion"))
     End Sub
 
-    ' With a tripolar cable, a circuit with neutral has no cable count, and 1000 A on a
-    ' three-phase circuit gives an economic section above 400 mm².
+    ' With a tripolar cable, a circuit with neutral has no cable count, 1000 A on a three-phase
+    ' circuit gives an economic section above 400 mm², and a Calculo table without the
+    ' ReduccionCO2 column takes no result.
     <Theory>
-    <InlineData("4", 100)>
-    <InlineData("3", 1000)>
-    Public Sub realizaCalculoSeDetieneSinGuardarElCircuito(ByVal idTipoCircuito As String, ByVal corrienteMaxima As Double)
-        consulta(proyecto, "UPDATE DatosGenerales SET idTipoCable=3")
+    <InlineData("UPDATE DatosGenerales SET idTipoCable=3", "4", 100)>
+    <InlineData("UPDATE DatosGenerales SET idTipoCable=3", "3", 1000)>
+    <InlineData("ALTER TABLE Calculo RENAME COLUMN ReduccionCO2 TO Reduccion", "3", 150)>
+    Public Sub realizaCalculoSeDetieneSinGuardarElCircuito(ByVal cambio As String, ByVal idTipoCircuito As String, ByVal corrienteMaxima As Double)
+        consulta(proyecto, cambio)
         agregaCircuito(idTipoCircuito, "Alimentador", corrienteMaxima)
         Using reloj = cierraMensajes()
             Assert.False(Calculo.realizaCalculo(proyecto))
         End Using
         Assert.Equal(0L, consulta(proyecto, "SELECT COUNT(*) FROM Calculo"))
+        ' The run ends under cultureSetFormat, as it started.
+        Assert.Equal(",", Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator)
     End Sub
 
     <Fact>

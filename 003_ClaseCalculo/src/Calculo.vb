@@ -14,8 +14,8 @@ Public Class Calculo
     Dim Circuito As New ClaseCircuito.Circuito
 
     ''' <summary>
-    ''' Returns False at the first circuit that cannot be sized and skips the rest. Rows already
-    ''' inserted for earlier circuits stay in the table.
+    ''' Returns False at the first circuit that cannot be sized or stored and skips the rest. Rows
+    ''' already inserted for earlier circuits stay in the table.
     ''' </summary>
     Public Function realizaCalculo(ByVal rutaArchivo As String) As Boolean
 
@@ -187,6 +187,9 @@ Public Class Calculo
 
                 If insertaCalculo(rutaArchivo, idCircuito, CStr(seccNominal), CI3, CJ3, CT3, CStr(seccElegida), CIElegido, CJElegido, CTElegido, tiempoRetorno, reducCO2) Then
                     Culture.cultureSetFormat()
+                Else
+                    Culture.cultureSetFormat()
+                    Return False
                 End If
             Else
                 Culture.cultureSetFormat()
@@ -245,6 +248,7 @@ Public Class Calculo
             Return True
         Catch ex As Exception
             conn.Close()
+            MsgBox(ex.Message)
             Return False
         End Try
     End Function
