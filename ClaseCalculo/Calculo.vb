@@ -23,17 +23,17 @@ Public Class Calculo
         ' latest run.
         EliminaRegistrosCalculo(rutaArchivo)
 
-        Dim vidaInstalacion, tno, XLT, tasaInteres, emisionCO2K1, emisionCO2K2, tmax, N_cables, numeroCircuitos, cantAux, resTemp, coefTemp As Double
+        Dim vidaInstalacion, numeroCables, temperaturaMaxima, tasaInteres, emisionCO2K1, emisionCO2K2, numeroConductores, tensionNominal, numeroCircuitos, cantAux, resistividad20C, coefTemp As Double
 
-        Dim idCircuito, descPreParamBus, origen, destino, idTipoCable, tipoCable, dt, regime As String
+        Dim idCircuito, descripcionProyecto, idTipoCircuito, descripcion, idTipoCable, tipoCable, fecha, tipoCircuito As String
 
-        Dim seccNominal, DEMk, ta, precioEnergia, aumentoAnualEnergia, aumentoAnualCarga, pesoCable, corrNomK, seccTeor, seccOptima, CJK As Double
+        Dim seccNominal, longitud, corrienteMaxima, precioEnergia, aumentoAnualEnergia, aumentoAnualCarga, pesoCable, horasDiarias, diasAnuales, seccOptima, costoCalculo As Double
 
-        Dim vt, mut, coefQ, CP1, CI1, CI2, CI3, CJ1, CJ2, CJ3, CT1, CT2, CT3 As Double
+        Dim horasAnuales, temperaturaMedia, coefQ, coefF, CI1, CI2, CI3, CJ1, CJ2, CJ3, CT1, CT2, CT3 As Double
 
-        Dim R20, TCF, tiempoRetorno, reducCO2 As Double
+        Dim coefR, RElegido, tiempoRetorno, reducCO2 As Double
 
-        Dim pesoK, precioVariacionAnualDemanda As Double
+        Dim temperaturaAmbienteMedia, precioVariacionAnualDemanda As Double
 
         Dim seccElegida, pesoElegido, CIElegido, CJElegido, CTElegido As Double
 
@@ -41,8 +41,8 @@ Public Class Calculo
         dsDG = DatosGenerales.muestraDatosGenerales(rutaArchivo)
         idTipoCable = dsDG.Tables("DatosGenerales").Rows(0).Item("idTipoCable") & ""
         tipoCable = dsDG.Tables("DatosGenerales").Rows(0).Item("TipoCable") & ""
-        dt = dsDG.Tables("DatosGenerales").Rows(0).Item("fecha") & ""
-        descPreParamBus = dsDG.Tables("DatosGenerales").Rows(0).Item("descripcion") & ""
+        fecha = dsDG.Tables("DatosGenerales").Rows(0).Item("fecha") & ""
+        descripcionProyecto = dsDG.Tables("DatosGenerales").Rows(0).Item("descripcion") & ""
         precioEnergia = dsDG.Tables("DatosGenerales").Rows(0).Item("precioEnergia") & ""
         aumentoAnualEnergia = dsDG.Tables("DatosGenerales").Rows(0).Item("aumentoAnualCostoEnergia") & ""
         precioVariacionAnualDemanda = dsDG.Tables("DatosGenerales").Rows(0).Item("precioVariacionAnualDemanda") & ""
@@ -54,7 +54,7 @@ Public Class Calculo
         Dim dsDI As New DataSet
         dsDI = DatosReferencia.muestraDatosInternos(rutaArchivo)
         numeroCircuitos = dsDI.Tables("DatosInternos").Rows(0).Item("numeroCircuitos") & ""
-        resTemp = dsDI.Tables("DatosInternos").Rows(0).Item("resistividadElectrica20C") & ""
+        resistividad20C = dsDI.Tables("DatosInternos").Rows(0).Item("resistividadElectrica20C") & ""
         coefTemp = dsDI.Tables("DatosInternos").Rows(0).Item("coeficienteTemperatura20C") & ""
         cantAux = dsDI.Tables("DatosInternos").Rows(0).Item("cantidadAuxiliar") & ""
 
@@ -68,38 +68,38 @@ Public Class Calculo
             ' Columns are read by position, so this mapping depends on the column order returned
             ' by consultaCircuitos.
             idCircuito = drw.Item(0)
-            origen = drw.Item(1)
-            destino = drw.Item(2)
-            regime = drw.Item(3)
-            tmax = drw.Item(4)
-            N_cables = drw.Item(5)
+            idTipoCircuito = drw.Item(1)
+            descripcion = drw.Item(2)
+            tipoCircuito = drw.Item(3)
+            numeroConductores = drw.Item(4)
+            tensionNominal = drw.Item(5)
             seccNominal = drw.Item(6)
-            DEMk = drw.Item(7)
-            ta = drw.Item(8)
+            longitud = drw.Item(7)
+            corrienteMaxima = drw.Item(8)
             aumentoAnualCarga = drw.Item(9)
-            XLT = drw.Item(10)
-            pesoK = drw.Item(11)
-            corrNomK = drw.Item(12)
-            seccTeor = drw.Item(13)
-            CJK = drw.Item(14)
+            temperaturaMaxima = drw.Item(10)
+            temperaturaAmbienteMedia = drw.Item(11)
+            horasDiarias = drw.Item(12)
+            diasAnuales = drw.Item(13)
+            costoCalculo = drw.Item(14)
 
 
             '''''' Datos Tecnicos ''''''
 
             pesoCable = DatosReferencia.muestraPesoCable(rutaArchivo, seccNominal)
-            tno = DatosReferencia.muestraNumeroCables(rutaArchivo, idTipoCable, origen)
+            numeroCables = DatosReferencia.muestraNumeroCables(rutaArchivo, idTipoCable, idTipoCircuito)
 
             ' A zero count from muestraNumeroCables stops the whole run, not just this circuit.
-            If tno = 0 Then MsgBox("Verifique o tipo de cabo do circuitos", MsgBoxStyle.OkOnly, "DEAC") : Return False
+            If numeroCables = 0 Then MsgBox("Verifique o tipo de cabo do circuitos", MsgBoxStyle.OkOnly, "DEAC") : Return False
 
-            ' Each result feeds the next: R20 feeds coefQ, coefQ and vt feed CP1, and CP1 and mut
-            ' feed seccOptima. Keep this order.
-            R20 = Formulas.r(aumentoAnualCarga, aumentoAnualEnergia, tasaInteres)
-            coefQ = Formulas.Q(R20, vidaInstalacion)
-            vt = Formulas.T(corrNomK, seccTeor)
-            CP1 = Formulas.F(tmax, numeroCircuitos, vt, precioEnergia, precioVariacionAnualDemanda, coefQ, tasaInteres)
-            mut = Formulas.teta_m(XLT, pesoK)
-            seccOptima = Formulas.Sec(ta, CP1, resTemp, cantAux, coefTemp, mut, CJK)
+            ' Each result feeds the next: coefR feeds coefQ, coefQ and horasAnuales feed coefF, and
+            ' coefF and temperaturaMedia feed seccOptima. Keep this order.
+            coefR = Formulas.r(aumentoAnualCarga, aumentoAnualEnergia, tasaInteres)
+            coefQ = Formulas.Q(coefR, vidaInstalacion)
+            horasAnuales = Formulas.T(horasDiarias, diasAnuales)
+            coefF = Formulas.F(numeroConductores, numeroCircuitos, horasAnuales, precioEnergia, precioVariacionAnualDemanda, coefQ, tasaInteres)
+            temperaturaMedia = Formulas.teta_m(temperaturaMaxima, temperaturaAmbienteMedia)
+            seccOptima = Formulas.Sec(corrienteMaxima, coefF, resistividad20C, cantAux, coefTemp, temperaturaMedia, costoCalculo)
 
             ' An economic section above 400 stops the run with a message instead of being stored.
             If seccOptima <= 400 Then
@@ -124,19 +124,19 @@ Public Class Calculo
 
                 Culture.cultureSetFormat()
 
-                Dim R1 As Double = Formulas.R_Sec(resTemp, cantAux, coefTemp, mut, seccNominal1)
-                Dim R2 As Double = Formulas.R_Sec(resTemp, cantAux, coefTemp, mut, seccNominal2)
+                Dim R1 As Double = Formulas.R_Sec(resistividad20C, cantAux, coefTemp, temperaturaMedia, seccNominal1)
+                Dim R2 As Double = Formulas.R_Sec(resistividad20C, cantAux, coefTemp, temperaturaMedia, seccNominal2)
                 ' R3, CJ3, CI3 and CT3 belong to the technically required section. They are the
                 ' baseline that the two catalogue sections are compared against.
-                Dim R3 As Double = Formulas.R_Sec(resTemp, cantAux, coefTemp, mut, seccNominal)
+                Dim R3 As Double = Formulas.R_Sec(resistividad20C, cantAux, coefTemp, temperaturaMedia, seccNominal)
 
-                CJ1 = Formulas.CJ(ta, R1, DEMk, CP1)
-                CJ2 = Formulas.CJ(ta, R2, DEMk, CP1)
-                CJ3 = Formulas.CJ(ta, R3, DEMk, CP1)
+                CJ1 = Formulas.CJ(corrienteMaxima, R1, longitud, coefF)
+                CJ2 = Formulas.CJ(corrienteMaxima, R2, longitud, coefF)
+                CJ3 = Formulas.CJ(corrienteMaxima, R3, longitud, coefF)
 
-                CI1 = Formulas.CI(CJK, DEMk, seccNominal1, tno)
-                CI2 = Formulas.CI(CJK, DEMk, seccNominal2, tno)
-                CI3 = Formulas.CI(CJK, DEMk, seccNominal, tno)
+                CI1 = Formulas.CI(costoCalculo, longitud, seccNominal1, numeroCables)
+                CI2 = Formulas.CI(costoCalculo, longitud, seccNominal2, numeroCables)
+                CI3 = Formulas.CI(costoCalculo, longitud, seccNominal, numeroCables)
 
                 CT1 = Formulas.CT(CI1, CJ1)
                 CT2 = Formulas.CT(CI2, CJ2)
@@ -151,7 +151,7 @@ Public Class Calculo
                     CJElegido = CJ1
                     CIElegido = CI1
                     CTElegido = CT1
-                    TCF = R1
+                    RElegido = R1
 
                 ElseIf CT2 < CT1 And CT2 < CT3 Then
 
@@ -160,7 +160,7 @@ Public Class Calculo
                     CJElegido = CJ2
                     CIElegido = CI2
                     CTElegido = CT2
-                    TCF = R2
+                    RElegido = R2
 
                 Else
 
@@ -169,16 +169,16 @@ Public Class Calculo
                     CJElegido = CJ3
                     CIElegido = CI3
                     CTElegido = CT3
-                    TCF = R3
+                    RElegido = R3
                 End If
 
                 ' Payback compares the chosen section's costs with the technical section's costs
                 ' (CI3, CJ3).
                 tiempoRetorno = Formulas.TRI(CIElegido, CI3, CJElegido, CJ3, vidaInstalacion)
-                Dim Z1 As Double = Formulas.Z1(vidaInstalacion, tmax, numeroCircuitos, ta, R3, TCF, vt, DEMk, emisionCO2K1)
+                Dim Z1 As Double = Formulas.Z1(vidaInstalacion, numeroConductores, numeroCircuitos, corrienteMaxima, R3, RElegido, horasAnuales, longitud, emisionCO2K1)
                 ' Uses the weight of the technical section against the weight of the chosen
                 ' section.
-                Dim Z2 As Double = Formulas.Z2(tmax, pesoCable, pesoElegido, DEMk, emisionCO2K2)
+                Dim Z2 As Double = Formulas.Z2(numeroConductores, pesoCable, pesoElegido, longitud, emisionCO2K2)
                 reducCO2 = Formulas.Z(Z1, Z2)
 
                 ' CStr formats the values for the insert, so they take the format that is active
