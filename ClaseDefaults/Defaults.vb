@@ -11,16 +11,16 @@ Public Class Defaults : Inherits CadenaConexion
 
     Function muestraDefaults(ByVal rutaArchivoConf As String) As DataSet
         Dim conn As New OleDbConnection(CadenaConexion(rutaArchivoConf))
-        Dim daVida As New OleDbDataAdapter("SELECT * FROM Predeterminados", conn)
-        Dim dsVida As New DataSet
+        Dim daDefaults As New OleDbDataAdapter("SELECT * FROM Predeterminados", conn)
+        Dim dsDefaults As New DataSet
 
         ' Fill opens and closes the connection itself when it is closed. The returned DataSet
         ' stays usable after the connection closes.
-        daVida.Fill(dsVida, "Predeterminados")
+        daDefaults.Fill(dsDefaults, "Predeterminados")
 
         conn.Close()
 
-        Return dsVida
+        Return dsDefaults
     End Function
 
     Function guardaDefaults(ByVal rutaArchivoConf As String, ByVal idTipoCable As String, ByVal precioEnergia As Double, ByVal aumentoAnualCostoEnergia As Double, ByVal precioVariacionAnualDemanda As Double, ByVal tasaInteres As Double, ByVal vidaInstalacion As Double, ByVal emisionCO2K1 As Double, ByVal emisionCO2K2 As Double, ByVal idTipoCircuito As String, ByVal tensionNominal As Double, ByVal seccionNominal As Double, ByVal longitud As Double, ByVal corrienteMaxima As Double, ByVal tasaAumentoAnualCarga As Double, ByVal temperaturaMaxima As Double, ByVal temperaturaAmbienteMedia As Double, ByVal horasDiarias As Double, ByVal diasAnuales As Double, ByVal costoCable As Double) As Boolean
